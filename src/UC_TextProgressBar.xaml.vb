@@ -4,6 +4,23 @@ Imports System.Windows.Controls
 Imports System.Windows.Data
 
 ''' <summary>
+''' A row of text steps (its Items) with a progress Value in percent.
+''' </summary>
+Public Class UC_TextProgressBar
+    Public Shared ReadOnly ValueProperty As DependencyProperty =
+        DependencyProperty.Register("Value", GetType(Integer), GetType(UC_TextProgressBar), New PropertyMetadata(0))
+
+    Public Property Value As Integer
+        Get
+            Return GetValue(ValueProperty)
+        End Get
+        Set(value As Integer)
+            SetValue(ValueProperty, value)
+        End Set
+    End Property
+End Class
+
+''' <summary>
 ''' True only for the container at the last index.
 ''' </summary>
 Public Class UC_TextProgressBar_ConvIsLastItem
