@@ -93,6 +93,7 @@ Public Class UC_TextProgressBar_ConvIsActiveItem
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
 
         Dim Prstr As ContentPresenter = TryCast(values(0), ContentPresenter)
+        If Not TypeOf values(1) Is Integer Then Return False
         Dim ProgressValue As Integer = values(1)
 
         Dim itC As ItemsControl = ItemsControl.ItemsControlFromItemContainer(Prstr)

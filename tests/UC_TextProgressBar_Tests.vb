@@ -51,6 +51,7 @@ Public Class UC_TextProgressBar_Tests
     Public Sub UnboundInputsGiveCollapsedOrFalse()
         Dim unset = DependencyProperty.UnsetValue
         Assert.Equal(Collapsed, ConvertSteps(0, Function(p, v) New UC_TextProgressBar_ConvIsProgressed().Convert({unset, unset}, Nothing, "False", Nothing))(0))
+        Assert.False(ConvertSteps(0, Function(p, v) New UC_TextProgressBar_ConvIsActiveItem().Convert({p, unset}, Nothing, Nothing, Nothing))(0))
         Assert.False(ConvertSteps(0, Function(p, v) New UC_TextProgressBar_ConvIsLastItem().Convert(New ContentPresenter(), Nothing, Nothing, Nothing))(0))
     End Sub
 End Class
